@@ -60,7 +60,7 @@ Partial Public Class JALLABEX2Handler
 
             pRow.Item("file_date").value = System.IO.File.GetCreationTime(filename)
 
-            Dim file = New IO.FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read)
+            Dim file = New System.IO.FileStream(filename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Try
                 ' The upper bound is Length - 1, so a 0-byte file gives an empty array and an
                 ' empty Base64 string.
