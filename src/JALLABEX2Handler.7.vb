@@ -262,7 +262,7 @@ Partial Public Class JALLABEX2Handler
                 cancelCheck = True
                 DRP_HasDataRow = False
                 For Each dr As DataRow In e.Row.Table.Rows
-                    If Not IsEmptyRow(dr) AndAlso Not IsCommentRow(dr) Then
+                    If dr.RowState <> DataRowState.Deleted AndAlso Not IsEmptyRow(dr) AndAlso Not IsCommentRow(dr) Then
                         cancelCheck = False
                         DRP_HasDataRow = True
                         Exit For

@@ -43,6 +43,8 @@ Namespace SyreRa.EDP
             Select Case err
                 Case EddErrors.Err65
                     Return "No matching record was found in the related section."
+                Case EddErrors.Err66
+                    Return "A required value is missing."
                 Case EddErrors.Err69
                     Return "Value is not in the list of valid values."
                 Case EddErrors.InvalidQualifier

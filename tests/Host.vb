@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Does the host's part as the example program does: the format from the output folder, a wired
-''' handler, and EDD files opened through the handler.
+''' handler, the package filled from a reference file, and EDD files opened through the handler.
 ''' </summary>
 Friend Module Host
 
@@ -10,6 +10,7 @@ Friend Module Host
         efd = New EddFormatDefinition(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SOLRELIX.xsd"))
         Dim handler As New JALLABEX2Handler
         handler.AddDataHandlers(efd)
+        efd.package.ReadXml(Data("ref.xml"))
         Return handler
     End Function
 
@@ -23,12 +24,32 @@ Friend Module Host
         Return handler.Open(Path.Combine(folder, fileName), efd, Path.GetFileNameWithoutExtension(fileName).Split("."c).Last())
     End Function
 
-    Function Data(ByVal fileName As String) As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", fileName)
+    ''' <summary>
+    ''' Opens one .xml EDD that holds every section given: its name, its column names separated by
+    ''' spaces, then one line per row with the values separated by "|" (an empty value is left out).
+    ''' </summary>
+    Function OpenXml(ByVal handler As JALLABEX2Handler, ByVal efd As EddFormatDefinition, ByVal ParamArray sections()() As String) As Boolean
+        Dim root As New XElement("SOLRELIX")
+        For Each section As String() In sections
+            Dim columns() As String = section(1).Split(" "c)
+            For Each line As String In section.Skip(2)
+                Dim values() As String = line.Split("|"c)
+                root.Add(New XElement(section(0), columns.Select(Function(c, i) New XElement(c, values(i))).Where(Function(x) x.Value.Length > 0)))
+            Next
+        Next
+        Return Open(handler, efd, "edd.xml", root.ToString())
     End Function
 
-    Function Errors(ByVal row As DataRow, ByVal column As String) As String
-        Return row.GetColumnError(column)
+    ''' <summary>
+    ''' The codes of a cell's errors, or of the row's errors without a column, as "[11] [47]".
+    ''' </summary>
+    Function Codes(ByVal row As DataRow, Optional ByVal column As String = Nothing) As String
+        Dim text As String = If(column Is Nothing, row.RowError, row.GetColumnError(column))
+        Return String.Join(" ", text.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(0, l.IndexOf("]"c) + 1)))
+    End Function
+
+    Function Data(ByVal fileName As String) As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", fileName)
     End Function
 
 End Module
