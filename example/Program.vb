@@ -1,8 +1,5 @@
 ' Plays the host program's part: loads the format, wires the handler, opens the EDD files named
 ' on the command line and prints every error the handler's rules give.
-Imports System.IO
-Imports Mono.Data.Sqlite
-Imports SyreRa.EDP
 
 Module Program
 

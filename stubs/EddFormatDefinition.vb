@@ -1,6 +1,5 @@
 ' Stand-in for the host program's library: a format definition built from the format's .xsd,
 ' and the package of reference tables that the host fills.
-Imports System.Xml.Schema
 
 Namespace SyreRa.EDP
 

@@ -1,5 +1,4 @@
 ' Stand-in for the host program's library: sections, their columns, lookups and relations.
-Imports System.Collections.ObjectModel
 
 Namespace SyreRa.EDP
 

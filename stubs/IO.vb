@@ -1,7 +1,4 @@
 ' Stand-in for the host program's library: the loaders that read an EDD file into the format's sections.
-Imports System.Globalization
-Imports ExcelDataReader
-Imports Microsoft.VisualBasic.FileIO
 
 Namespace SyreRa.EDP.IO
 

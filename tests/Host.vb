@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Does the host's part as the example program does: the format from the output folder, a wired
 ''' handler, the package filled from a reference file, and EDD files opened through the handler.
