@@ -46,6 +46,20 @@ Friend Module Host
         Return String.Join(" ", text.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(0, l.IndexOf("]"c) + 1)))
     End Function
 
+    ''' <summary>
+    ''' Connects the package, as the host does, to a new SQLite database made by the statements given.
+    ''' </summary>
+    Sub Connect(ByVal efd As EddFormatDefinition, ByVal facilityId As Integer, ByVal ParamArray statements() As String)
+        Dim connection As New SqliteConnection("Data Source=" & Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".sqlite"))
+        connection.Open()
+        For Each statement As String In statements
+            Using command As New SqliteCommand(statement, connection)
+                command.ExecuteNonQuery()
+            End Using
+        Next
+        efd.package.Connection = New SyreRa.Common.Data.Connection(connection, facilityId)
+    End Sub
+
     Function Data(ByVal fileName As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", fileName)
     End Function
