@@ -6,14 +6,6 @@ Public Class DatabaseTests
     Private efd As EddFormatDefinition
     Private ReadOnly handler As JALLABEX2Handler = Host.Wire(efd)
 
-    Private Function NewRow(ByVal section As String, ByVal ParamArray values() As String) As DataRow
-        Dim row As DataRow = efd.Tables(section).NewRow()
-        For i As Integer = 0 To values.Length - 1 Step 2
-            row(values(i)) = values(i + 1)
-        Next
-        Return row
-    End Function
-
     <Fact>
     Public Sub SampleAndTestIdsComeFromTheTargetAndNewSampleIdsFromTheDatabase()
         Host.Connect(efd, 1, "create table dt_sample (sample_id integer, sys_sample_code text)", "insert into dt_sample values (9, 'OLD')")
@@ -32,11 +24,11 @@ Public Class DatabaseTests
         tests.Columns.Add("test_id", GetType(Integer))
         tests.Rows.Add(7, "8260B", New DateTime(2021, 3, 6), "T", "INITIAL", "NA", 70)
         tests.Rows.Add(7, "FIELD MEASURE", New DateTime(2021, 3, 5, 10, 15, 0), "N", "INITIAL", "NA", 71)
-        Assert.Equal(7, handler.GetSampleId(NewRow("Sample_v4", "sys_sample_code", "S-1"), samples.NewRow()))
-        Assert.Equal(10, handler.GetSampleId(NewRow("Sample_v4", "sys_sample_code", "S-2"), samples.NewRow()))
-        Assert.Equal(-1, handler.GetSampleId(NewRow("Sample_v4", "sys_sample_code", "S-3"), tests.NewRow()))
-        Assert.Equal(70, handler.GetTestID(NewRow("TestResultQC_v4", "sys_sample_code", "S-1", "lab_anl_method_name", "8260B", "analysis_date", "2021-03-06", "fraction", "T", "test_type", "INITIAL"), tests.NewRow()))
-        Assert.Equal(71, handler.GetTestID(NewRow("FieldResults_v4", "sys_sample_code", "S-1", "result_date", "2021-03-05", "result_time", "10:15"), tests.NewRow()))
+        Assert.Equal(7, handler.GetSampleId(NewRow(efd, "Sample_v4", "sys_sample_code", "S-1"), samples.NewRow()))
+        Assert.Equal(10, handler.GetSampleId(NewRow(efd, "Sample_v4", "sys_sample_code", "S-2"), samples.NewRow()))
+        Assert.Equal(-1, handler.GetSampleId(NewRow(efd, "Sample_v4", "sys_sample_code", "S-3"), tests.NewRow()))
+        Assert.Equal(70, handler.GetTestID(NewRow(efd, "TestResultQC_v4", "sys_sample_code", "S-1", "lab_anl_method_name", "8260B", "analysis_date", "2021-03-06", "fraction", "T", "test_type", "INITIAL"), tests.NewRow()))
+        Assert.Equal(71, handler.GetTestID(NewRow(efd, "FieldResults_v4", "sys_sample_code", "S-1", "result_date", "2021-03-05", "result_time", "10:15"), tests.NewRow()))
     End Sub
 
     <Fact>

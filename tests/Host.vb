@@ -60,6 +60,17 @@ Friend Module Host
         efd.package.Connection = New SyreRa.Common.Data.Connection(connection, facilityId)
     End Sub
 
+    ''' <summary>
+    ''' A new row of a section, its columns set from pairs of a name and a value.
+    ''' </summary>
+    Function NewRow(ByVal efd As EddFormatDefinition, ByVal section As String, ByVal ParamArray values() As String) As DataRow
+        Dim row As DataRow = efd.Tables(section).NewRow()
+        For i As Integer = 0 To values.Length - 1 Step 2
+            row(values(i)) = values(i + 1)
+        Next
+        Return row
+    End Function
+
     Function Data(ByVal fileName As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", fileName)
     End Function

@@ -6,14 +6,6 @@ Public Class MappingTests
     Private efd As EddFormatDefinition
     Private ReadOnly handler As JALLABEX2Handler = Host.Wire(efd)
 
-    Private Function NewRow(ByVal section As String, ByVal ParamArray values() As String) As DataRow
-        Dim row As DataRow = efd.Tables(section).NewRow()
-        For i As Integer = 0 To values.Length - 1 Step 2
-            row(values(i)) = values(i + 1)
-        Next
-        Return row
-    End Function
-
     <Fact>
     Public Sub PopulateAndHasDecisionsFollowTheirColumns()
         Dim decisions As New Dictionary(Of String, Func(Of DataRow, Boolean)) From {
@@ -35,33 +27,33 @@ Public Class MappingTests
             {"Sample_v4.sample_delivery_group", AddressOf handler.HasSampleDeliveryGroup}}
         For Each decision As KeyValuePair(Of String, Func(Of DataRow, Boolean)) In decisions
             Dim name() As String = decision.Key.Split("."c)
-            Assert.False(decision.Value(NewRow(name(0))), decision.Key)
-            Assert.True(decision.Value(NewRow(name(0), name(1), "2021-03-05")), decision.Key)
+            Assert.False(decision.Value(NewRow(efd, name(0))), decision.Key)
+            Assert.True(decision.Value(NewRow(efd, name(0), name(1), "2021-03-05")), decision.Key)
         Next
-        Assert.False(handler.Populate_dt_well(NewRow("Well_v4", "datum_value", "1")))
-        Assert.True(handler.HasValue(NewRow("Location_v4", "total_depth", "5"), " total_depth "))
+        Assert.False(handler.Populate_dt_well(NewRow(efd, "Well_v4", "datum_value", "1")))
+        Assert.True(handler.HasValue(NewRow(efd, "Location_v4", "total_depth", "5"), " total_depth "))
     End Sub
 
     <Fact>
     Public Sub ValueFunctionsBuildDatesNamesUnitsAndFlags()
-        Assert.Equal(New DateTime(2021, 3, 5, 10, 15, 0), handler.GetResultDate(NewRow("FieldResults_v4", "result_date", "2021-03-05", "result_time", "10:15")))
-        Assert.Equal(New DateTime(2021, 3, 5), handler.GetResultDate(NewRow("FieldResults_v4", "result_date", "2021-03-05")))
-        Assert.Equal(New DateTime(2021, 3, 5, 10, 15, 0), handler.GetFileDate(NewRow("Files_v4", "file_date", "2021-03-05 10:15:42")))
+        Assert.Equal(New DateTime(2021, 3, 5, 10, 15, 0), handler.GetResultDate(NewRow(efd, "FieldResults_v4", "result_date", "2021-03-05", "result_time", "10:15")))
+        Assert.Equal(New DateTime(2021, 3, 5), handler.GetResultDate(NewRow(efd, "FieldResults_v4", "result_date", "2021-03-05")))
+        Assert.Equal(New DateTime(2021, 3, 5, 10, 15, 0), handler.GetFileDate(NewRow(efd, "Files_v4", "file_date", "2021-03-05 10:15:42")))
         Dim target As New DataTable("dt_sample")
         target.Columns.Add("facility_id")
         target.Columns.Add("ebatch")
         Dim targetRow As DataRow = target.Rows.Add(DBNull.Value, "3")
-        Assert.Equal("Ebatch 3", handler.GetGroupCode(NewRow("Sample_v4"), targetRow))
+        Assert.Equal("Ebatch 3", handler.GetGroupCode(NewRow(efd, "Sample_v4"), targetRow))
         efd.EddFilename = Path.Combine("edds", "site.Sample_v4.txt")
         targetRow("facility_id") = "5"
-        Assert.Equal("site*5", handler.GetGroupCode(NewRow("Sample_v4"), targetRow))
-        Assert.Equal("site", handler.GetEddIdentifier(NewRow("Sample_v4"), targetRow))
-        Assert.Equal({"Yes", "No", "maybe"}, {"y", "N", "maybe"}.Select(Function(v) handler.GetReportableResult(NewRow("TestResultQC_v4", "reportable_result", v))))
-        Assert.Equal("ft", handler.GetDepthUnit(NewRow("Location_v4", "top_casing_elev", "12")))
-        Assert.Equal(DBNull.Value, handler.GetDepthUnit(NewRow("Location_v4")))
-        Assert.Equal("ft", handler.GetLocationUnits(NewRow("Location_v4", "total_depth", "12")))
-        Assert.Equal("report", handler.GetTitle(NewRow("Files_v4", "file_name", "report.pdf")))
-        Assert.Equal("NA", handler.GetColumnNumber(NewRow("TestResultQC_v4")))
+        Assert.Equal("site*5", handler.GetGroupCode(NewRow(efd, "Sample_v4"), targetRow))
+        Assert.Equal("site", handler.GetEddIdentifier(NewRow(efd, "Sample_v4"), targetRow))
+        Assert.Equal({"Yes", "No", "maybe"}, {"y", "N", "maybe"}.Select(Function(v) handler.GetReportableResult(NewRow(efd, "TestResultQC_v4", "reportable_result", v))))
+        Assert.Equal("ft", handler.GetDepthUnit(NewRow(efd, "Location_v4", "top_casing_elev", "12")))
+        Assert.Equal(DBNull.Value, handler.GetDepthUnit(NewRow(efd, "Location_v4")))
+        Assert.Equal("ft", handler.GetLocationUnits(NewRow(efd, "Location_v4", "total_depth", "12")))
+        Assert.Equal("report", handler.GetTitle(NewRow(efd, "Files_v4", "file_name", "report.pdf")))
+        Assert.Equal("NA", handler.GetColumnNumber(NewRow(efd, "TestResultQC_v4")))
     End Sub
 
     <Fact>
@@ -85,9 +77,9 @@ Public Class MappingTests
         Next
         Assert.Equal({"LAB", "FIELD"}, target.Tables("rt_matrix_class").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
         Assert.Equal(1, target.Tables("rt_company_type").Rows.Count)
-        Assert.False(handler.AddFileType(NewRow("Files_v4", "file_type", ".pdf")))
-        Assert.True(handler.AddFileType(NewRow("Files_v4", "file_type", ".doc")))
-        Dim level As DataRow = NewRow("WaterLevel_v4", "lnapl_cas_rn", "8006-61-9", "dnapl_cas_rn", "79-01-6")
+        Assert.False(handler.AddFileType(NewRow(efd, "Files_v4", "file_type", ".pdf")))
+        Assert.True(handler.AddFileType(NewRow(efd, "Files_v4", "file_type", ".doc")))
+        Dim level As DataRow = NewRow(efd, "WaterLevel_v4", "lnapl_cas_rn", "8006-61-9", "dnapl_cas_rn", "79-01-6")
         Assert.Equal("8006-61-9", handler.Populate_lnapl_analyte_detail(level, targetRow))
         Assert.Equal("79-01-6", handler.Populate_dnapl_analyte_detail(level, targetRow))
         Assert.Equal({"8006-61-9 R", "79-01-6 R"}, target.Tables("rt_analyte_detail").Rows.Cast(Of DataRow).Select(Function(r) r("cas_rn").ToString & " " & r("status_flag").ToString))
