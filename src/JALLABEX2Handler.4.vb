@@ -45,7 +45,7 @@ Partial Public Class JALLABEX2Handler
                 Me.ERR55(e)
             Case "sys_loc_code"
                 Me.ERR05(e)
-                Me.ERR06(e, Me.Location)
+                Me.ERR06(e, Me.VI_Locations)
                 Me.ERR19(e)
                 Me.ERR55(e)
                 Me.ERR67(e)

@@ -110,9 +110,9 @@ Partial Public Class JALLABEX2Handler
         Else
 
             ' The parent row is reused across calls to save a relation lookup. It is refreshed
-            ' when it is missing, detached, deleted or belongs to a different sys_sample_code than
-            ' the edited row.
-            If sampleRow Is Nothing OrElse sampleRow.RowState = DataRowState.Detached OrElse sampleRow.RowState = DataRowState.Deleted OrElse Not sampleRow.Item("sys_sample_code").ToString.Equals(dataRow.Item("sys_sample_code")) Then
+            ' when it is missing, detached, deleted, not a row of the relation's parent table or
+            ' belongs to a different sys_sample_code than the edited row.
+            If sampleRow Is Nothing OrElse sampleRow.RowState = DataRowState.Detached OrElse sampleRow.RowState = DataRowState.Deleted OrElse sampleRow.Table IsNot relation.ParentTable OrElse Not sampleRow.Item("sys_sample_code").ToString.Equals(dataRow.Item("sys_sample_code")) Then
                 sampleRow = relation.GetParentRow(e.Row)
                 ' A row with no parent sample cannot be compared, so it is cleared rather than
                 ' flagged.

@@ -35,15 +35,18 @@ Public Class ChecksTests
     Public Sub SampleAndResultSectionsCheckDepthsTypesDatesLimitsAndBatches()
         Dim results As String = "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type cas_rn result_value result_unit result_type_code reportable_result detect_flag interpreted_qualifiers reporting_detection_limit detection_limit_unit"
         Assert.True(Host.OpenXml(handler, efd,
+            {"Location_v4", "sys_loc_code", "L-1"},
+            {"VI_Locations_v4", "sys_loc_code loc_type", "SS-1|SUBSLAB"},
             {"Sample_v4", "sys_sample_code sample_type_code sample_matrix_code sample_source parent_sample_code sample_date sys_loc_code sampling_technique",
              "S-1|N|WG|FIELD||2021-03-05|L-1|", "S-2|TB|SO|LAB|S-2|2021-03-05|L-1|grab", "S-3|FD|AO|FIELD||2021-03-05||grab"},
             {"TestResultQC_v4", results,
              "S-2|8260B|2021-03-01|T|NA|INITIAL|71-43-2|5|ug/l|TRG|Yes|N|J|-1|ug/l",
              "S-2|8260B|2021-03-06|T|NA|INITIAL|71-43-2||ug/l|TRG|Yes|Y|UX||",
              "S-3|8260B|2021-03-06|T|NA|INITIAL|108-88-3|1|ug/l|TRG|Yes|Y||1|ug/l"},
+            {"TestResultQC_v4", "sys_sample_code analysis_date sys_loc_code", "S-3|2021-03-06|L$1"},
             {"Batch_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "S-2|8260B|2021-03-06|T|NA|INITIAL", "S-2|8270|2021-03-06|T|NA|INITIAL"},
-            {"VI_Samples_v4", "sys_sample_code sample_type_code sample_matrix_code sample_start_date", "VS-1|N|AI|2021-03-05"},
-            {"VI_TestResultsQC_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "VS-1|TO-15|2021-03-01|N|NA|INITIAL"},
+            {"VI_Samples_v4", "sys_sample_code sample_type_code sample_matrix_code sample_start_date sys_loc_code", "VS-1|N|AI|2021-03-05|SS-1", "VS-2|N|AI|2021-03-05|SS-9", "S-3|N|AI|2021-03-10|SS-1"},
+            {"VI_TestResultsQC_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "S-3|TO-15|2021-03-09|N|NA|INITIAL", "VS-1|TO-15|2021-03-01|N|NA|INITIAL"},
             {"VI_Batches_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "VS-1|TO-15|2021-03-02|N|NA|INITIAL"}))
         Dim sample As DataRowCollection = Rows("Sample_v4")
         Assert.Equal("[34]", Codes(sample(0), "start_depth"))
@@ -66,9 +69,11 @@ Public Class ChecksTests
         Assert.Equal("[37] [6]", Codes(result(1), "result_value"))
         Assert.Equal("[104]", Codes(result(1), "interpreted_qualifiers"))
         Assert.False(result(2).HasErrors)
+        Assert.Equal("[49]", Codes(result(3), "sys_loc_code"))
         Assert.Equal({"", "[65]"}, Rows("Batch_v4").Cast(Of DataRow).Select(Function(r) Codes(r)))
         Assert.Equal("[110]", Codes(Rows("VI_Samples_v4")(0), "sample_duration"))
-        Assert.Equal("[9]", Codes(Rows("VI_TestResultsQC_v4")(0), "analysis_date"))
+        Assert.Equal({"", "[15]"}, Rows("VI_Samples_v4").Cast(Of DataRow).Take(2).Select(Function(r) Codes(r, "sys_loc_code")))
+        Assert.Equal({"[9]", "[9]"}, Rows("VI_TestResultsQC_v4").Cast(Of DataRow).Select(Function(r) Codes(r, "analysis_date")))
         Assert.Equal("[65]", Codes(Rows("VI_Batches_v4")(0)))
     End Sub
 
