@@ -71,6 +71,7 @@ Partial Public Class JALLABEX2Handler
                 ' characters.
                 pRow.Item("content").value = Convert.ToBase64String(bytes)
             Catch ex As Exception
+                SyreRa.Common.Message.Show(ex)
             Finally
                 file.Close()
             End Try

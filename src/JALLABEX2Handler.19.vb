@@ -541,7 +541,7 @@ Partial Public Class JALLABEX2Handler
 
         ' True means this file type is not yet in the package's rt_file_type, so a reference row
         ' is to be added.
-        If _formatDefinition.package.Tables("rt_file_type").Select(String.Format("file_type='{0}'", row("file_type").ToString)).Length = 0 Then
+        If _formatDefinition.package.Tables("rt_file_type").Select(String.Format("file_type='{0}'", row("file_type").ToString.Replace("'", "''"))).Length = 0 Then
             Return True
         End If
         Return False
@@ -589,9 +589,11 @@ Partial Public Class JALLABEX2Handler
         r("cas_rn") = row("Lnapl_cas_rn")
         r("status_flag") = "R"
 
-        rt.Rows.Add(r)
-        ' Returns the CAS number so the mapped column receives it after the reference row is
-        ' added.
+        ' The reference row is added once per CAS number; the CAS number is returned either way
+        ' so the mapped column receives it.
+        If rt.Select(String.Format("cas_rn='{0}'", row("Lnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
+            rt.Rows.Add(r)
+        End If
         Return row("Lnapl_cas_rn")
     End Function
 
@@ -600,7 +602,9 @@ Partial Public Class JALLABEX2Handler
         Dim r As DataRow = targetRow.Table.DataSet.Tables("rt_analyte_detail").NewRow
         r("cas_rn") = row("Dnapl_cas_rn")
         r("status_flag") = "R"
-        targetRow.Table.DataSet.Tables("rt_analyte_detail").Rows.Add(r)
+        If targetRow.Table.DataSet.Tables("rt_analyte_detail").Select(String.Format("cas_rn='{0}'", row("Dnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
+            targetRow.Table.DataSet.Tables("rt_analyte_detail").Rows.Add(r)
+        End If
         Return row("Dnapl_cas_rn")
     End Function
 

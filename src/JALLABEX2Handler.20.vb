@@ -344,9 +344,9 @@ Partial Public Class JALLABEX2Handler
     End Sub
 
     Public Function GetSupersetTable(ByVal xlsFilename As String) As DataTable
+        Dim oledbComm As New System.Data.OleDb.OleDbConnection
         Try
             Dim ds As New DataTable
-            Dim oledbComm As New System.Data.OleDb.OleDbConnection
             Dim dataAdptr As New System.Data.OleDb.OleDbDataAdapter
             Dim sb As New System.Text.StringBuilder
 
@@ -390,6 +390,7 @@ Partial Public Class JALLABEX2Handler
             oledbComm.Dispose()
             Return ds
         Catch ex As Exception
+            oledbComm.Dispose()
             Message.Show(ex)
         End Try
 

@@ -443,8 +443,8 @@ done:
                 AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors._Error_65)
                 Exit Sub
             End If
-            RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors._Error_65)
         End If
+        RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors._Error_65)
     End Sub
 
     Friend Sub ERR25(ByVal e As DataColumnChangeEventArgs)

@@ -429,6 +429,7 @@ Partial Public Class JALLABEX2Handler
                     VI_TestResultQC_Refresh(sender, e, edp)
             End Select
         Catch ex As Exception
+            SyreRa.Common.Message.Show(ex)
         End Try
 
     End Sub

@@ -47,7 +47,8 @@ Public Class ChecksTests
             {"Batch_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "S-2|8260B|2021-03-06|T|NA|INITIAL", "S-2|8270|2021-03-06|T|NA|INITIAL"},
             {"VI_Samples_v4", "sys_sample_code sample_type_code sample_matrix_code sample_start_date sys_loc_code", "VS-1|N|AI|2021-03-05|SS-1", "VS-2|N|AI|2021-03-05|SS-9", "S-3|N|AI|2021-03-10|SS-1"},
             {"VI_TestResultsQC_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "S-3|TO-15|2021-03-09|N|NA|INITIAL", "VS-1|TO-15|2021-03-01|N|NA|INITIAL"},
-            {"VI_Batches_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "VS-1|TO-15|2021-03-02|N|NA|INITIAL"}))
+            {"VI_Batches_v4", "sys_sample_code lab_anl_method_name analysis_date fraction column_number test_type", "VS-1|TO-15|2021-03-02|N|NA|INITIAL"},
+            {"BasicChemistry_v4", "sys_sample_code parent_sample_code", "BC-1|BC-9"}))
         Dim sample As DataRowCollection = Rows("Sample_v4")
         Assert.Equal("[34]", Codes(sample(0), "start_depth"))
         Assert.Equal("[115]", Codes(sample(0), "sampling_technique"))
@@ -75,6 +76,10 @@ Public Class ChecksTests
         Assert.Equal({"", "[15]"}, Rows("VI_Samples_v4").Cast(Of DataRow).Take(2).Select(Function(r) Codes(r, "sys_loc_code")))
         Assert.Equal({"[9]", "[9]"}, Rows("VI_TestResultsQC_v4").Cast(Of DataRow).Select(Function(r) Codes(r, "analysis_date")))
         Assert.Equal("[65]", Codes(Rows("VI_Batches_v4")(0)))
+        Dim chemistry As DataRow = Rows("BasicChemistry_v4")(0)
+        Assert.Equal("[65]", Codes(chemistry, "parent_sample_code"))
+        chemistry("parent_sample_code") = DBNull.Value
+        Assert.Equal("", Codes(chemistry, "parent_sample_code"))
     End Sub
 
     <Fact>

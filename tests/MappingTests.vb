@@ -70,18 +70,18 @@ Public Class MappingTests
         target.Tables("rt_analyte_detail").Columns.Add("status_flag")
         Dim targetRow As DataRow = target.Tables.Add("dt_sample").NewRow()
         targetRow.Table.Columns.Add("ebatch")
+        Dim level As DataRow = NewRow(efd, "WaterLevel_v4", "lnapl_cas_rn", "8006-61-9", "dnapl_cas_rn", "79-01-6")
         For i As Integer = 1 To 2
             Assert.Equal("LAB", handler.MatrixClass_LAB(Nothing, targetRow))
             Assert.Equal("FIELD", handler.MatrixClass_FIELD(Nothing, targetRow))
             Assert.Equal("CONSULTANT", handler.CompanyType_CONSULTANT(Nothing, targetRow))
+            Assert.Equal("8006-61-9", handler.Populate_lnapl_analyte_detail(level, targetRow))
+            Assert.Equal("79-01-6", handler.Populate_dnapl_analyte_detail(level, targetRow))
         Next
         Assert.Equal({"LAB", "FIELD"}, target.Tables("rt_matrix_class").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
         Assert.Equal(1, target.Tables("rt_company_type").Rows.Count)
         Assert.False(handler.AddFileType(NewRow(efd, "Files_v4", "file_type", ".pdf")))
         Assert.True(handler.AddFileType(NewRow(efd, "Files_v4", "file_type", ".doc")))
-        Dim level As DataRow = NewRow(efd, "WaterLevel_v4", "lnapl_cas_rn", "8006-61-9", "dnapl_cas_rn", "79-01-6")
-        Assert.Equal("8006-61-9", handler.Populate_lnapl_analyte_detail(level, targetRow))
-        Assert.Equal("79-01-6", handler.Populate_dnapl_analyte_detail(level, targetRow))
         Assert.Equal({"8006-61-9 R", "79-01-6 R"}, target.Tables("rt_analyte_detail").Rows.Cast(Of DataRow).Select(Function(r) r("cas_rn").ToString & " " & r("status_flag").ToString))
     End Sub
 
