@@ -18,28 +18,28 @@ Partial Public Class JALLABEX2Handler
     Private Sub ERR69(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If Not .IsNull("subsample_amount") AndAlso .IsNull("subsample_amount_unit") Then
-                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount"), CType(63, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), CType(63, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount"), EddErrors.Err63)
+                AddError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), EddErrors.Err63)
             ElseIf Not .IsNull("subsample_amount_unit") AndAlso .IsNull("subsample_amount") Then
-                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), CType(63, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("subsample_amount"), CType(63, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), EddErrors.Err63)
+                AddError(e.Row, e.Row.Table.Columns("subsample_amount"), EddErrors.Err63)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount"), CType(63, EddErrors))
-                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), CType(63, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount"), EddErrors.Err63)
+                RemoveError(e.Row, e.Row.Table.Columns("subsample_amount_unit"), EddErrors.Err63)
             End If
         End With
     End Sub
     Private Sub ERR70(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If Not .IsNull("final_volume") AndAlso .IsNull("final_volume_unit") Then
-                RemoveError(e.Row, e.Row.Table.Columns("final_volume"), CType(100, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("final_volume_unit"), CType(100, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("final_volume"), EddErrors.Err100)
+                AddError(e.Row, e.Row.Table.Columns("final_volume_unit"), EddErrors.Err100)
             ElseIf Not .IsNull("final_volume_unit") AndAlso .IsNull("final_volume") Then
-                RemoveError(e.Row, e.Row.Table.Columns("final_volume_unit"), CType(100, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("final_volume"), CType(100, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("final_volume_unit"), EddErrors.Err100)
+                AddError(e.Row, e.Row.Table.Columns("final_volume"), EddErrors.Err100)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("final_volume"), CType(100, EddErrors))
-                RemoveError(e.Row, e.Row.Table.Columns("final_volume_unit"), CType(100, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("final_volume"), EddErrors.Err100)
+                RemoveError(e.Row, e.Row.Table.Columns("final_volume_unit"), EddErrors.Err100)
             End If
         End With
     End Sub
@@ -48,9 +48,9 @@ Partial Public Class JALLABEX2Handler
             ' A null result_type_code raises no error. Only a filled code other than "TIC" is
             ' flagged, compared without regard to case.
             If Not .IsNull("tic_retention_time") AndAlso Not .IsNull("result_type_code") AndAlso Not .Item("result_type_code").ToString.ToUpperInvariant = "TIC" Then
-                AddError(e.Row, e.Row.Table.Columns("result_type_code"), CType(101, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err101)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("result_type_code"), CType(101, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err101)
             End If
         End With
     End Sub
@@ -60,9 +60,9 @@ Partial Public Class JALLABEX2Handler
             ' A null validated_yn reads as an empty string, so it never matches "N" and raises no
             ' error.
             If Not .IsNull("validator_qualifiers") AndAlso .Item("validated_yn").ToString.ToUpperInvariant = "N" Then
-                AddError(e.Row, e.Row.Table.Columns("validated_yn"), CType(102, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("validated_yn"), EddErrors.Err102)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("validated_yn"), CType(102, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("validated_yn"), EddErrors.Err102)
             End If
         End With
     End Sub
@@ -72,9 +72,9 @@ Partial Public Class JALLABEX2Handler
             ' The error goes on validator_qualifiers, the field that must be filled once
             ' validated_yn is "Y" and interpreted_qualifiers is present.
             If .IsNull("validator_qualifiers") AndAlso Not .IsNull("interpreted_qualifiers") AndAlso .Item("validated_yn").ToString.ToUpperInvariant = "Y" Then
-                AddError(e.Row, e.Row.Table.Columns("validator_qualifiers"), CType(103, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("validator_qualifiers"), EddErrors.Err103)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("validator_qualifiers"), CType(103, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("validator_qualifiers"), EddErrors.Err103)
             End If
         End With
     End Sub
@@ -82,15 +82,15 @@ Partial Public Class JALLABEX2Handler
     Private Sub ERR75(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("foundation_depth_unit") AndAlso Not .IsNull("foundation_depth") Then
-                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth"), CType(105, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), CType(105, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth"), EddErrors.Err105)
+                AddError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), EddErrors.Err105)
             ElseIf .IsNull("foundation_depth") AndAlso Not .IsNull("foundation_depth_unit") Then
-                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), CType(105, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("foundation_depth"), CType(105, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), EddErrors.Err105)
+                AddError(e.Row, e.Row.Table.Columns("foundation_depth"), EddErrors.Err105)
 
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth"), CType(105, EddErrors))
-                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), CType(105, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth"), EddErrors.Err105)
+                RemoveError(e.Row, e.Row.Table.Columns("foundation_depth_unit"), EddErrors.Err105)
 
             End If
         End With
@@ -100,9 +100,9 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             If .IsNull("foundation_thickness_unit") AndAlso
                     Not (.IsNull("foundation_wall_thickness") AndAlso .IsNull("foundation_floor_thickness")) Then
-                AddError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), CType(106, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EddErrors.Err106)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), CType(106, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EddErrors.Err106)
             End If
         End With
     End Sub
@@ -113,27 +113,27 @@ Partial Public Class JALLABEX2Handler
             ' For example, with only alt_x_coord given, alt_y_coord, alt_identifier and
             ' alt_coord_type_code each get error 107.
             If .IsNull("alt_x_coord") AndAlso Not (.IsNull("alt_y_coord") AndAlso .IsNull("alt_identifier") AndAlso .IsNull("alt_coord_type_code")) Then
-                AddError(e.Row, e.Row.Table.Columns("alt_x_coord"), CType(107, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("alt_x_coord"), EddErrors.Err107)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("alt_x_coord"), CType(107, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("alt_x_coord"), EddErrors.Err107)
             End If
 
             If .IsNull("alt_y_coord") AndAlso Not (.IsNull("alt_x_coord") AndAlso .IsNull("alt_identifier") AndAlso .IsNull("alt_coord_type_code")) Then
-                AddError(e.Row, e.Row.Table.Columns("alt_y_coord"), CType(107, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("alt_y_coord"), EddErrors.Err107)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("alt_y_coord"), CType(107, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("alt_y_coord"), EddErrors.Err107)
             End If
 
             If .IsNull("alt_identifier") AndAlso Not (.IsNull("alt_y_coord") AndAlso .IsNull("alt_x_coord") AndAlso .IsNull("alt_coord_type_code")) Then
-                AddError(e.Row, e.Row.Table.Columns("alt_identifier"), CType(107, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("alt_identifier"), EddErrors.Err107)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("alt_identifier"), CType(107, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("alt_identifier"), EddErrors.Err107)
             End If
 
             If .IsNull("alt_coord_type_code") AndAlso Not (.IsNull("alt_y_coord") AndAlso .IsNull("alt_identifier") AndAlso .IsNull("alt_x_coord")) Then
-                AddError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), CType(107, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), EddErrors.Err107)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), CType(107, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), EddErrors.Err107)
             End If
         End With
     End Sub
@@ -144,9 +144,9 @@ Partial Public Class JALLABEX2Handler
             'If loc_type = Outdoor then sys_loc_code must be present in Outdoor_Locations 
             If Not .IsNull("sys_loc_code") AndAlso .Item("loc_type").ToString.ToUpperInvariant = "OUTDOOR" _
                 AndAlso VI_Outdoor_Locations.Select(String.Format("sys_loc_code = '{0}'", .Item("sys_loc_code").ToString.Replace("'", "''"))).Length = 0 Then
-                AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(108, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err108)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(108, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err108)
             End If
         End With
     End Sub
@@ -156,9 +156,9 @@ Partial Public Class JALLABEX2Handler
             ' When building_loc_type_code is filled, it must be "OUTDOOR" in any case. An empty
             ' value is allowed.
             If Not .IsNull("building_loc_type_code") AndAlso Not .Item("building_loc_type_code").ToString.ToUpperInvariant = "OUTDOOR" Then
-                AddError(e.Row, e.Row.Table.Columns("building_loc_type_code"), CType(109, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("building_loc_type_code"), EddErrors.Err109)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("building_loc_type_code"), CType(109, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("building_loc_type_code"), EddErrors.Err109)
             End If
         End With
     End Sub
@@ -169,9 +169,9 @@ Partial Public Class JALLABEX2Handler
             ' case-sensitive, so err80MatrixCodes must hold upper-case codes. A null matrix code
             ' becomes an empty string.
             If .IsNull("sample_duration") AndAlso err80MatrixCodes.Contains(.Item("sample_matrix_code").ToString.ToUpperInvariant) Then
-                AddError(e.Row, e.Row.Table.Columns("sample_duration"), CType(110, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sample_duration"), EddErrors.Err110)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sample_duration"), CType(110, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sample_duration"), EddErrors.Err110)
             End If
         End With
     End Sub
@@ -181,9 +181,9 @@ Partial Public Class JALLABEX2Handler
             ' Only the missing unit is flagged. A unit given without a duration raises nothing
             ' here.
             If .IsNull("sample_duration_unit") AndAlso Not .IsNull("sample_duration") Then
-                AddError(e.Row, e.Row.Table.Columns("sample_duration_unit"), CType(111, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sample_duration_unit"), EddErrors.Err111)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sample_duration_unit"), CType(111, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sample_duration_unit"), EddErrors.Err111)
             End If
         End With
     End Sub
@@ -191,9 +191,9 @@ Partial Public Class JALLABEX2Handler
     Private Sub ERR82(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("seal_adequate_yn") AndAlso .Item("tracer_test_conducted_yn").ToString.ToUpperInvariant = "Y" Then
-                AddError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), CType(112, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), EddErrors.Err112)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), CType(112, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), EddErrors.Err112)
             End If
         End With
     End Sub
@@ -201,9 +201,9 @@ Partial Public Class JALLABEX2Handler
     Private Sub ERR83(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("purge_pid_unit") AndAlso Not .IsNull("purge_pid") Then
-                AddError(e.Row, e.Row.Table.Columns("purge_pid_unit"), CType(113, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("purge_pid_unit"), EddErrors.Err113)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("purge_pid_unit"), CType(113, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("purge_pid_unit"), EddErrors.Err113)
             End If
         End With
     End Sub
@@ -212,9 +212,9 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             ' The unit is required when either gauge reading is present.
             If .IsNull("vac_gauge_unit") AndAlso Not (.IsNull("vac_gauge_initial") AndAlso .IsNull("vac_gauge_final")) Then
-                AddError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), CType(114, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), EddErrors.Err114)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), CType(114, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), EddErrors.Err114)
             End If
         End With
     End Sub
@@ -222,9 +222,9 @@ Partial Public Class JALLABEX2Handler
     Private Sub ERR85(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("sampling_technique") AndAlso .Item("sample_source").ToString.ToUpperInvariant = "FIELD" Then
-                AddError(e.Row, e.Row.Table.Columns("sampling_technique"), CType(115, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sampling_technique"), EddErrors.Err115)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sampling_technique"), CType(115, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sampling_technique"), EddErrors.Err115)
             End If
         End With
     End Sub
@@ -239,9 +239,9 @@ Partial Public Class JALLABEX2Handler
                 .IsNull("counting_error") AndAlso
                 .IsNull("uncertainty") AndAlso
                 .IsNull("critical_value") Then
-                AddError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), CType(1, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EddErrors.Err1)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), CType(1, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("interpreted_qualifiers"), EddErrors.Err1)
             End If
         End With
     End Sub
@@ -308,7 +308,7 @@ Partial Public Class JALLABEX2Handler
                         CType(Tbl.Columns("data_provider"), EddColumn).Lookup = Nothing
                         'need remove duplicate error message.
                         For Each dr As DataRow In Tbl.Rows
-                            RemoveError(dr, dr.Table.Columns("data_provider"), CType(69, EddErrors))
+                            RemoveError(dr, dr.Table.Columns("data_provider"), EddErrors.Err69)
                         Next
 
                     Else
