@@ -309,7 +309,7 @@ Partial Public Class JALLABEX2Handler
             ' Single quotes are doubled because the values go into a DataTable.Select filter as
             ' quoted literals. analysis_date goes in as its ToString text under the current
             ' culture.
-            Dim filter As String = String.Format("sys_sample_code = '{0}' AND lab_anl_method_name = '{1}' AND analysis_date = '{2}' AND fraction = '{3}' AND test_type = '{4}' and column_number = '{5}'", row("sys_sample_code").ToString().Replace("'", "''"), row("lab_anl_method_name").ToString().Replace("'", "''"), row("analysis_date").ToString().Replace("'", "''"), row("fraction").ToString().Replace("'", "''"), row("test_type").ToString().Replace("'", "''"), row("column_number").ToString().Replace("'", "''"))
+            Dim filter As String = String.Format(TEST_CRITERIA, row("sys_sample_code").ToString().Replace("'", "''"), row("lab_anl_method_name").ToString().Replace("'", "''"), row("analysis_date").ToString().Replace("'", "''"), row("fraction").ToString().Replace("'", "''"), row("test_type").ToString().Replace("'", "''"), row("column_number").ToString().Replace("'", "''"))
             ' Any key value containing "#" skips the check, so an existing ERR65 on the row stays
             ' as it was.
             If filter.IndexOf("#") < 0 Then

@@ -227,7 +227,7 @@ Partial Public Class JALLABEX2Handler
                     ' its quoted literal in the Select expression. For example, O'Neil becomes
                     ' 'O''Neil'. Every value is compared as text, so analysis_date must render the
                     ' same way in both tables.
-                    Dim filter As String = String.Format("sys_sample_code = '{0}' AND lab_anl_method_name = '{1}' AND analysis_date = '{2}' AND fraction = '{3}' AND test_type = '{4}' and column_number = '{5}'", .Item("sys_sample_code").ToString.Replace("'", "''"),
+                    Dim filter As String = String.Format(VI_TEST_CRITERIA, .Item("sys_sample_code").ToString.Replace("'", "''"),
                                                         .Item("lab_anl_method_name").ToString.Replace("'", "''"), .Item("analysis_date").ToString.Replace("'", "''"), .Item("fraction").ToString.Replace("'", "''"), .Item("test_type").ToString.Replace("'", "''"), .Item("column_number").ToString.Replace("'", "''"))
 
                     ' A row whose sample code starts with a comment indicator is left alone. Exit
