@@ -1,7 +1,4 @@
 Imports SyreRa.EDP
-Imports SyreRa.Common.CommonUtils
-Imports SyreRa.Common.Xml
-Imports SyreRa.Common.CommonQuery
 
 Partial Public Class JALLABEX2Handler
     Inherits SyreRa.EDP.EddCustomHandler

@@ -4,8 +4,6 @@ Imports System.IO
 Partial Public Class JALLABEX2Handler
     Inherits EddCustomHandler
 
-    Private ColumnNameBuffer As List(Of String)
-
     ''' <summary>
     ''' Caches the format's tables, wires the validation handlers, reads the program codes file and
     ''' builds the accuracy unit maps from the schema's enum includes.
@@ -318,8 +316,6 @@ Partial Public Class JALLABEX2Handler
                 Else
                     AddError(e.Row, EddErrors.ERR65)
                 End If
-
-                row = Nothing
             End If
         End If
     End Sub

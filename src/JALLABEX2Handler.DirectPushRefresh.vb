@@ -1,5 +1,3 @@
-Imports EC = SyreRa.Common.Extensions
-
 Partial Public Class JALLABEX2Handler
     Inherits EddCustomHandler
 

@@ -81,7 +81,6 @@ Partial Public Class JALLABEX2Handler
             pRow.Item("file_date").value = DBNull.Value
             pRow.Item("content").value = DBNull.Value
         End If
-        pRow = Nothing
         _ButtonClicked = False
     End Sub
 

@@ -1,6 +1,5 @@
 Imports Microsoft.VisualBasic
 Imports System
-Imports SyreRa.Common.Extensions
 
 Imports SyreRa.EDP
 

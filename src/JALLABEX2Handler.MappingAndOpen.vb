@@ -3,14 +3,11 @@ Imports SyreRa.EDP
 Imports SyreRa.EDP.IO
 Imports System.Data
 Imports System.IO
-Imports System.IO.Ports
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Xml
 Imports System.Xml.XPath
 Imports SyreRa.Common.Data
-Imports SyreRa.Common.IO
-Imports SyreRa.Common.Collections
 
 
 Partial Public Class JALLABEX2Handler

@@ -1,6 +1,3 @@
-Imports SyreRa.EDP.EDPLibrary
-Imports SyreRa.EDP.ClassExtensions
-Imports SyreRa.Common.ExtensionMethods
 Imports SyreRa.EDP
 
 

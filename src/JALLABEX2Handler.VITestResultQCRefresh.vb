@@ -1,6 +1,5 @@
 Option Explicit On
 Imports SyreRa.EDP
-Imports SyreRa.EDP.CustomEddHandler
 Partial Public Class JALLABEX2Handler
  Inherits SyreRa.EDP.EddCustomHandler
 

@@ -1,15 +1,4 @@
-Imports System.Net.Mail
-
 Imports SyreRa.EDP
-Imports SyreRa.Common.Controls
-Imports SyreRa.Common.Collections
-Imports SyreRa.Common.BindingUtilities
-Imports SyreRa.Common.CompareUtilities
-Imports SyreRa.Common.ControlUtilities
-Imports SyreRa.Common.FileUtilities
-Imports SyreRa.Common.DateUtilities
-Imports SyreRa.Common.ThreadingUtilities
-Imports SyreRa.Common.Window
 
 Partial Public Class JALLABEX2Handler
     Inherits EddCustomHandler

@@ -3,8 +3,6 @@ Imports EDP = SyreRa.EDP
 Partial Public Class JALLABEX2Handler
     Inherits EDP.EddCustomHandler
 
-    Private _bufferedRecordCodes As List(Of String)
-
 #Region "COLUMN_CODE"
     Private Sub VI_Samples_ColumnChanged(sender As Object, e As DataColumnChangeEventArgs)
         ' The name is lowercased before matching, so every Case label must be lowercase or it will
@@ -229,8 +227,6 @@ Partial Public Class JALLABEX2Handler
             ' than flagging it, so only a parseable pair can fail the range test.
             Me.RemoveError(e.Row, e.Row.Table.Columns("Latitude"), ERR.ERR11)
             Me.RemoveError(e.Row, e.Row.Table.Columns("Longitude"), ERR.ERR11)
-
-            dRow = Nothing
             Exit Sub
         End If
 
@@ -260,8 +256,6 @@ Partial Public Class JALLABEX2Handler
             Me.RemoveError(e.Row, e.Row.Table.Columns("Latitude"), ERR.ERR11)
             Me.RemoveError(e.Row, e.Row.Table.Columns("Longitude"), ERR.ERR11)
         End If
-
-        dRow = Nothing
     End Sub
 
     'ERR#02 Check for a parent sample code equal to the sample code (a circular reference should be flagged)
@@ -283,9 +277,6 @@ Partial Public Class JALLABEX2Handler
         Else
             Me.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), ERR.ERR02)
         End If
-
-
-        dRow = Nothing
 
     End Sub
 
@@ -315,9 +306,6 @@ Partial Public Class JALLABEX2Handler
         Else
             Me.RemoveError(e.Row, e.Row.Table.Columns("reporting_detection_limit"), ERR.ERR12)
         End If
-
-
-        dRow = Nothing
     End Sub
 
     ' Check for incomplete coordinates in sample_location table record
@@ -358,8 +346,6 @@ Partial Public Class JALLABEX2Handler
         Else
             Me.RemoveError(e.Row, e.Row.Table.Columns("alt_coord_type_code"), ERR.ERR66)
         End If
-
-        dRow = Nothing
 
     End Sub
 
@@ -402,9 +388,6 @@ Partial Public Class JALLABEX2Handler
 
 
         End If
-
-
-        dRow = Nothing
     End Sub
 
 #End Region
