@@ -29,17 +29,17 @@ Partial Public Class JALLABEX2Handler
 
         If fd.ShowDialog = DialogResult.Cancel Then Return
 
-        ' The flag allows PopulatedFileFields to run only after a file was picked in this dialog.
+        ' The flag allows PopulateFileFields to run only after a file was picked in this dialog.
         ' It is cleared again at the end of that method.
         _ButtonClicked = True
 
         e.Cell.Value = System.IO.Path.GetFileName(fd.FileName)
 
-        PopulatedFileFields(e, fd.FileName)
+        PopulateFileFields(e, fd.FileName)
 
     End Sub
 
-    Private Sub PopulatedFileFields(ByVal e As Object, ByVal filename As String)
+    Private Sub PopulateFileFields(ByVal e As Object, ByVal filename As String)
         If _ButtonClicked = False Then Return
         Dim pRow = e.cell.row.cells
         If System.IO.File.Exists(filename) Then

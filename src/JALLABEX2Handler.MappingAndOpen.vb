@@ -378,7 +378,7 @@ Partial Public Class JALLABEX2Handler
 
     ''' <summary>
     ''' The database's letter case for dip_or_elevation is looked up at most once. foundCase and
-    ''' IsUpperOrLower keep the answer for later rows. When the constraint shows no single case,
+    ''' dipOrElevationCase keep the answer for later rows. When the constraint shows no single case,
     ''' values pass through unchanged.
     ''' </summary>
     Public Function GetDipOrElevation(ByVal eddrow As DataRow)
@@ -386,7 +386,7 @@ Partial Public Class JALLABEX2Handler
         Try
             If row.IsNull("dip_or_elevation") Then Return DBNull.Value
 
-            Select Case IsUpperOrLower.ToUpper
+            Select Case dipOrElevationCase.ToUpper
                 Case "UPPER"
                     Return row("dip_or_elevation").ToString().ToUpper
                 Case "LOWER"
@@ -400,11 +400,11 @@ Partial Public Class JALLABEX2Handler
                     foundCase = True
                     Select Case result.ToUpper
                         Case "UPPER"
-                            IsUpperOrLower = "UPPER"
-                            Return row("dip_or_elevation").ToString().ToUpper
+                            dipOrElevationCase = "UPPER"
+                            Return eddrow("dip_or_elevation").ToString().ToUpper
                         Case "LOWER"
-                            IsUpperOrLower = "LOWER"
-                            Return row("dip_or_elevation").ToString().ToLower
+                            dipOrElevationCase = "LOWER"
+                            Return eddrow("dip_or_elevation").ToString().ToLower
                         Case Else
                             Return row("dip_or_elevation")
                     End Select
@@ -424,17 +424,17 @@ Partial Public Class JALLABEX2Handler
         ' Reads the check constraint text on DT_WATER_LEVEL.DIP_OR_ELEVATION from the Oracle data
         ' dictionary, using the connection's database name as the owner. A null name becomes an
         ' empty string before quotes are doubled.
-        Dim stcq As String = String.Format("select c.search_condition from all_constraints c inner join all_cons_columns cc on c.constraint_name = cc.constraint_name and c.owner = cc.owner where c.owner='{0}' and cc.table_name='DT_WATER_LEVEL' and cc.column_name='DIP_OR_ELEVATION'", If(schema, String.Empty).Replace("'", "''"))
+        Dim constraintQuery As String = String.Format("select c.search_condition from all_constraints c inner join all_cons_columns cc on c.constraint_name = cc.constraint_name and c.owner = cc.owner where c.owner='{0}' and cc.table_name='DT_WATER_LEVEL' and cc.column_name='DIP_OR_ELEVATION'", If(schema, String.Empty).Replace("'", "''"))
 
-        Dim sc As Object = _formatDefinition.package.Connection.ExecuteScalar(stcq)
-        Dim dipORelevations As String = "'dip', 'elevation'"
+        Dim searchCondition As Object = _formatDefinition.package.Connection.ExecuteScalar(constraintQuery)
+        Dim dipOrElevationValues As String = "'dip', 'elevation'"
 
-        If TypeOf sc Is String Then
+        If TypeOf searchCondition Is String Then
             ' Upper case is tested first. A constraint that lists the values in mixed case matches
             ' neither test, and the result stays empty.
-            If sc.ToString.Contains(dipORelevations.ToUpper) Then
+            If searchCondition.ToString.Contains(dipOrElevationValues.ToUpper) Then
                 result = "UPPER"
-            ElseIf sc.ToString.Contains(dipORelevations.ToLower) Then
+            ElseIf searchCondition.ToString.Contains(dipOrElevationValues.ToLower) Then
                 result = "LOWER"
             Else
                 'not worried about mix match
@@ -454,7 +454,7 @@ Partial Public Class JALLABEX2Handler
         Dim dip As String = String.Empty
         Try
 
-            Select Case IsUpperOrLower.ToUpper
+            Select Case dipOrElevationCase.ToUpper
                 Case "UPPER"
                     dip = "DIP"
                 Case "LOWER"
@@ -466,10 +466,10 @@ Partial Public Class JALLABEX2Handler
                     foundCase = True
                     Select Case result.ToUpper
                         Case "UPPER"
-                            IsUpperOrLower = "UPPER"
+                            dipOrElevationCase = "UPPER"
                             dip = "DIP"
                         Case "LOWER"
-                            IsUpperOrLower = "LOWER"
+                            dipOrElevationCase = "LOWER"
                             dip = "dip"
                         Case Else
                             dip = "ERROR"

@@ -568,18 +568,18 @@ done:
         ' filled.
         If Not dataRow.IsNull("validated_yn") Then
             Dim validated_yn As String = dataRow("validated_yn").ToString.ToUpper
-            Dim validator_qualifiers As Boolean = dataRow.IsNull("validator_qualifiers")
-            Dim interpreted_qualifiers As Boolean = dataRow.IsNull("interpreted_qualifiers")
-            Dim lab_qualifiers As Boolean = dataRow.IsNull("lab_qualifiers")
+            Dim validator_qualifiers_null As Boolean = dataRow.IsNull("validator_qualifiers")
+            Dim interpreted_qualifiers_null As Boolean = dataRow.IsNull("interpreted_qualifiers")
+            Dim lab_qualifiers_null As Boolean = dataRow.IsNull("lab_qualifiers")
 
             ' This flags validator_qualifiers when it is null while lab and interpreted qualifiers
             ' are present and validated_yn is Y.
-            If validator_qualifiers AndAlso Not lab_qualifiers AndAlso Not interpreted_qualifiers AndAlso validated_yn = "Y" Then
+            If validator_qualifiers_null AndAlso Not lab_qualifiers_null AndAlso Not interpreted_qualifiers_null AndAlso validated_yn = "Y" Then
                 ' Each branch removes the error from the other column, so at most one of the two
                 ' qualifier columns is flagged.
                 RemoveError(e.Row, dataRow.Table.Columns("interpreted_qualifiers"), EddErrors._Error_66)
                 AddError(e.Row, dataRow.Table.Columns("validator_qualifiers"), EddErrors._Error_66)
-            ElseIf interpreted_qualifiers AndAlso (Not validator_qualifiers OrElse (Not lab_qualifiers AndAlso validator_qualifiers AndAlso validated_yn = "N")) Then
+            ElseIf interpreted_qualifiers_null AndAlso (Not validator_qualifiers_null OrElse (Not lab_qualifiers_null AndAlso validator_qualifiers_null AndAlso validated_yn = "N")) Then
                 RemoveError(e.Row, dataRow.Table.Columns("validator_qualifiers"), EddErrors._Error_66)
                 AddError(e.Row, dataRow.Table.Columns("interpreted_qualifiers"), EddErrors._Error_66)
             Else

@@ -63,7 +63,7 @@ Partial Public Class JALLABEX2Handler
                         If .Item(e.Column.ColumnName).ToString.Length <> 0 Then
                             If Not IsCommentRow(e.Row) Then
                                 Dim col As EddColumn
-                                Dim tmp As Double
+                                Dim number As Double
                                 Dim str As String = .Item(e.Column.ColumnName).ToString
                                 Select Case e.Column.ColumnName.ToLower
                                     ' These three columns are padded to width 3, and only when the
@@ -71,8 +71,8 @@ Partial Public Class JALLABEX2Handler
                                     ' becomes "005". "-5", "12a" and "1234" are left as they are.
                                     Case "horz_datum_code", "loc_county_code", "county"
                                         If str.Length < 3 _
-                                                    AndAlso Double.TryParse(str, tmp) _
-                                                    AndAlso tmp >= 0 Then
+                                                    AndAlso Double.TryParse(str, number) _
+                                                    AndAlso number >= 0 Then
                                             ' _skipUpdate must be cleared after the write, or
                                             ' every later value in the load would skip padding.
                                             _skipUpdate = True

@@ -260,21 +260,21 @@ Partial Public Class JALLABEX2Handler
             ' below.
             If (e.Row.RowState = DataRowState.Deleted) OrElse (e.Row.RowState = DataRowState.Detached) Then
                 cancelCheck = True
-                DRP_HasDataRow = False
+                DPR_HasDataRow = False
                 For Each dr As DataRow In e.Row.Table.Rows
                     If dr.RowState <> DataRowState.Deleted AndAlso Not IsEmptyRow(dr) AndAlso Not IsCommentRow(dr) Then
                         cancelCheck = False
-                        DRP_HasDataRow = True
+                        DPR_HasDataRow = True
                         Exit For
                     End If
                 Next
             Else
                 ' Once linked, later edits and empty or comment rows change nothing, so relations
                 ' are not rebuilt for every provider row.
-                If DRP_HasDataRow OrElse IsEmptyRow(e.Row) _
+                If DPR_HasDataRow OrElse IsEmptyRow(e.Row) _
                         OrElse IsCommentRow(e.Row) Then Exit Sub
 
-                DRP_HasDataRow = True
+                DPR_HasDataRow = True
                 cancelCheck = True
             End If
 
@@ -290,17 +290,17 @@ Partial Public Class JALLABEX2Handler
                         ' The relation name is fixed per child table, so this check keeps a second
                         ' add from duplicating it.
                         If Not DataProvider.DataSet.Relations.Contains(relationName) Then
-                            Dim parentColumsn() As DataColumn = {DataProvider.Columns("data_provider")}
+                            Dim parentColumns() As DataColumn = {DataProvider.Columns("data_provider")}
                             Dim ChildColumns() As DataColumn = {Tbl.Columns("data_provider")}
-                            Dim rel As EddRelation = New EddRelation(New DataRelation(relationName, parentColumsn, ChildColumns), parentColumsn, ChildColumns)
+                            Dim rel As EddRelation = New EddRelation(New DataRelation(relationName, parentColumns, ChildColumns), parentColumns, ChildColumns)
                             Tbl.ParentRelations.Add(rel)
                             CType(DataProvider, EddTable).ChildRelations.Add(rel)
                         End If
                         ' Only the first lookup seen for a table is stored. That value is put back
                         ' when the provider rows are gone, so a later pass cannot overwrite it
                         ' with the Nothing set below.
-                        If Not DRP_Lookup.ContainsKey(Tbl.TableName) Then
-                            DRP_Lookup.Add(Tbl.TableName, CType(Tbl.Columns("data_provider"), EddColumn).Lookup)
+                        If Not DPR_Lookup.ContainsKey(Tbl.TableName) Then
+                            DPR_Lookup.Add(Tbl.TableName, CType(Tbl.Columns("data_provider"), EddColumn).Lookup)
                         End If
                         ' The lookup is cleared and error 69 removed from every row so that the
                         ' relation now carries the provider check and no row shows the same
@@ -319,8 +319,8 @@ Partial Public Class JALLABEX2Handler
                         If CType(Tbl.Columns("data_provider"), EddColumn).ParentRelations IsNot Nothing Then
                             CType(Tbl.Columns("data_provider"), EddColumn).ParentRelations = Nothing
                         End If
-                        If DRP_Lookup.ContainsKey(Tbl.TableName) Then
-                            CType(Tbl.Columns("data_provider"), EddColumn).Lookup = DRP_Lookup.Item(Tbl.TableName)
+                        If DPR_Lookup.ContainsKey(Tbl.TableName) Then
+                            CType(Tbl.Columns("data_provider"), EddColumn).Lookup = DPR_Lookup.Item(Tbl.TableName)
                         End If
                     End If
 

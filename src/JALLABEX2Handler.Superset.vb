@@ -164,20 +164,20 @@ Partial Public Class JALLABEX2Handler
     ''' </summary>
     Private Function ConvertToDate(ByVal value As String, ByVal column As SyreRa.EDP.EddColumn) As Object
         If column.DefinedTypeName = "DateTime" AndAlso (column.DateTimeType = SyreRa.EDP.EddColumn.DateTimeTypes.OADate OrElse column.DateTimeType = SyreRa.EDP.EddColumn.DateTimeTypes.DateOnly) Then
-            Dim ticks As Double
-            If Double.TryParse(value, ticks) Then
+            Dim oaDate As Double
+            If Double.TryParse(value, oaDate) Then
                 Try
-                    Return DateTime.FromOADate(ticks)
+                    Return DateTime.FromOADate(oaDate)
                 Catch ex As Exception
                     Return value
                 End Try
             End If
         ElseIf column.DefinedTypeName = "DateTime" AndAlso column.DateTimeType = SyreRa.EDP.EddColumn.DateTimeTypes.TimeOnly Then
-            Dim ticks As Double
-            If Double.TryParse(value, ticks) Then
+            Dim oaDate As Double
+            If Double.TryParse(value, oaDate) Then
                 Try
                     ' Only the time of day is kept: 0.75 gives "18:00:00".
-                    Return DateTime.FromOADate(ticks).TimeOfDay.ToString
+                    Return DateTime.FromOADate(oaDate).TimeOfDay.ToString
                 Catch ex As Exception
                     Return value
                 End Try

@@ -377,12 +377,12 @@ Partial Public Class JALLABEX2Handler
     ''' A Dictionary key can appear only once. Adding a lookup under an existing key throws instead
     ''' of replacing the old entry.
     ''' </summary>
-    Dim DRP_Lookup As New Dictionary(Of String, EddLookup)
-    Dim DRP_HasDataRow As Boolean = False
+    Dim DPR_Lookup As New Dictionary(Of String, EddLookup)
+    Dim DPR_HasDataRow As Boolean = False
 
     Dim _ButtonClicked As Boolean = False
 
     Dim foundCase As Boolean = False
-    Dim IsUpperOrLower As String = String.Empty
+    Dim dipOrElevationCase As String = String.Empty
     Dim OpenDialog
 End Class
