@@ -221,12 +221,11 @@ Partial Public Class JALLABEX2Handler
     End Function
 
     Public Function Populate_dt_well(ByVal eddRow As DataRow) As Boolean
-        Dim row As DataRow = eddRow
         ' For the Well table, a row is created when any EddColumn outside wellExcludeColumns has a
         ' value. Non-EddColumn columns never count.
-        If row.Table.TableName = Well.TableName Then
-            For Each col As DataColumn In row.Table.Columns
-                If Not row.IsNull(col) AndAlso Not wellExcludeColumns.Contains(col.ColumnName) Then
+        If eddRow.Table.TableName = Well.TableName Then
+            For Each col As DataColumn In eddRow.Table.Columns
+                If Not eddRow.IsNull(col) AndAlso Not wellExcludeColumns.Contains(col.ColumnName) Then
                     If TypeOf col Is EddColumn Then
                         Return True
                     End If
@@ -234,10 +233,10 @@ Partial Public Class JALLABEX2Handler
             Next
             Return False
         Else
-            If Not row.IsNull("depth_to_bedrock") _
-            OrElse Not row.IsNull("top_casing_elev") _
-            OrElse Not row.IsNull("depth_to_top_of_screen") _
-            OrElse Not row.IsNull("datum_start_date") Then
+            If Not eddRow.IsNull("depth_to_bedrock") _
+            OrElse Not eddRow.IsNull("top_casing_elev") _
+            OrElse Not eddRow.IsNull("depth_to_top_of_screen") _
+            OrElse Not eddRow.IsNull("datum_start_date") Then
                 Return True
             Else
                 Return False
@@ -260,27 +259,25 @@ Partial Public Class JALLABEX2Handler
     End Function
 
     Function GetHorzAccuracyUnit(ByVal eddRow As DataRow)
-        Dim row As DataRow = eddRow
         ' Only codes longer than one character are looked up in horzUnits. Other values, and codes
         ' with no entry, are returned as given.
-        If Not row.IsNull("horz_accuracy_unit") AndAlso row("horz_accuracy_unit").ToString.Length > 1 Then
-            If horzUnits.ContainsKey(row("horz_accuracy_unit").ToString) Then
-                Return horzUnits.Item(row("horz_accuracy_unit").ToString)
+        If Not eddRow.IsNull("horz_accuracy_unit") AndAlso eddRow("horz_accuracy_unit").ToString.Length > 1 Then
+            If horzUnits.ContainsKey(eddRow("horz_accuracy_unit").ToString) Then
+                Return horzUnits.Item(eddRow("horz_accuracy_unit").ToString)
             End If
         End If
-        Return row("horz_accuracy_unit")
+        Return eddRow("horz_accuracy_unit")
     End Function
 
 
     Function GetElevAccuracyUnit(ByVal eddRow As DataRow)
-        Dim row As DataRow = eddRow
         ' Uses the same rule as the horizontal unit, with the elevUnits map.
-        If Not row.IsNull("elev_accuracy_unit") AndAlso row("elev_accuracy_unit").ToString.Length > 1 Then
-            If elevUnits.ContainsKey(row("elev_accuracy_unit").ToString) Then
-                Return elevUnits.Item(row("elev_accuracy_unit").ToString)
+        If Not eddRow.IsNull("elev_accuracy_unit") AndAlso eddRow("elev_accuracy_unit").ToString.Length > 1 Then
+            If elevUnits.ContainsKey(eddRow("elev_accuracy_unit").ToString) Then
+                Return elevUnits.Item(eddRow("elev_accuracy_unit").ToString)
             End If
         End If
-        Return row("elev_accuracy_unit")
+        Return eddRow("elev_accuracy_unit")
     End Function
 
     Function GetLocationUnits(ByVal eddRow As DataRow)
@@ -358,7 +355,7 @@ Partial Public Class JALLABEX2Handler
         Dim configureNewGroupType As Boolean = False
         If Not _formatDefinition.package.Connection Is Nothing Then
             Try
-                If targetRow.Table.DataSet.Tables("st_group_type").Select(String.Format("group_type = 'file_id'")).Length = 0 Then
+                If targetRow.Table.DataSet.Tables("st_group_type").Select("group_type = 'file_id'").Length = 0 Then
                     Dim query As String = "select group_type from st_group_type where group_type = 'file_id'"
                     Dim dataset As New DataSet
                     _formatDefinition.package.Connection.Fill(dataset, "group_type", query)
@@ -382,18 +379,17 @@ Partial Public Class JALLABEX2Handler
     ''' values pass through unchanged.
     ''' </summary>
     Public Function GetDipOrElevation(ByVal eddrow As DataRow)
-        Dim row As DataRow = eddrow
         Try
-            If row.IsNull("dip_or_elevation") Then Return DBNull.Value
+            If eddrow.IsNull("dip_or_elevation") Then Return DBNull.Value
 
             Select Case dipOrElevationCase.ToUpper
                 Case "UPPER"
-                    Return row("dip_or_elevation").ToString().ToUpper
+                    Return eddrow("dip_or_elevation").ToString().ToUpper
                 Case "LOWER"
-                    Return row("dip_or_elevation").ToString().ToLower
+                    Return eddrow("dip_or_elevation").ToString().ToLower
                 Case Else
                     If foundCase Then
-                        Return row("dip_or_elevation")
+                        Return eddrow("dip_or_elevation")
                     End If
                     Dim result As String = GetCaseSensitivity()
 
@@ -406,13 +402,13 @@ Partial Public Class JALLABEX2Handler
                             dipOrElevationCase = "LOWER"
                             Return eddrow("dip_or_elevation").ToString().ToLower
                         Case Else
-                            Return row("dip_or_elevation")
+                            Return eddrow("dip_or_elevation")
                     End Select
             End Select
 
         Catch ex As Exception
 
-            Return row("dip_or_elevation")
+            Return eddrow("dip_or_elevation")
 
         End Try
     End Function
@@ -534,23 +530,21 @@ Partial Public Class JALLABEX2Handler
     End Function
 
     Public Function AddFileType(ByVal eddRow As DataRow) As Boolean
-        Dim row As DataRow = eddRow
 
         ' True means this file type is not yet in the package's rt_file_type, so a reference row
         ' is to be added.
-        If _formatDefinition.package.Tables("rt_file_type").Select(String.Format("file_type='{0}'", row("file_type").ToString.Replace("'", "''"))).Length = 0 Then
+        If _formatDefinition.package.Tables("rt_file_type").Select(String.Format("file_type='{0}'", eddRow("file_type").ToString.Replace("'", "''"))).Length = 0 Then
             Return True
         End If
         Return False
     End Function
 
     Public Function GetTitle(ByVal eddRow As DataRow) As String
-        Dim row As DataRow = eddRow
-        If row.IsNull("title") Then
+        If eddRow.IsNull("title") Then
             ' With no title, the file name without its extension is used as the title.
-            Return Path.GetFileNameWithoutExtension(row("file_name").ToString)
+            Return Path.GetFileNameWithoutExtension(eddRow("file_name").ToString)
         Else
-            Return row("title").ToString
+            Return eddRow("title").ToString
         End If
     End Function
 
@@ -580,29 +574,27 @@ Partial Public Class JALLABEX2Handler
     End Function
 
     Public Function Populate_lnapl_analyte_detail(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As String
-        Dim row As DataRow = eddRow
-        Dim rt As Object = targetRow.Table.DataSet.Tables("rt_analyte_detail")
+        Dim rt As DataTable = targetRow.Table.DataSet.Tables("rt_analyte_detail")
         Dim r As DataRow = rt.NewRow
-        r("cas_rn") = row("Lnapl_cas_rn")
+        r("cas_rn") = eddRow("Lnapl_cas_rn")
         r("status_flag") = "R"
 
         ' The reference row is added once per CAS number; the CAS number is returned either way
         ' so the mapped column receives it.
-        If rt.Select(String.Format("cas_rn='{0}'", row("Lnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
+        If rt.Select(String.Format("cas_rn='{0}'", eddRow("Lnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
             rt.Rows.Add(r)
         End If
-        Return row("Lnapl_cas_rn")
+        Return eddRow("Lnapl_cas_rn")
     End Function
 
     Public Function Populate_dnapl_analyte_detail(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As String
-        Dim row As DataRow = eddRow
         Dim r As DataRow = targetRow.Table.DataSet.Tables("rt_analyte_detail").NewRow
-        r("cas_rn") = row("Dnapl_cas_rn")
+        r("cas_rn") = eddRow("Dnapl_cas_rn")
         r("status_flag") = "R"
-        If targetRow.Table.DataSet.Tables("rt_analyte_detail").Select(String.Format("cas_rn='{0}'", row("Dnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
+        If targetRow.Table.DataSet.Tables("rt_analyte_detail").Select(String.Format("cas_rn='{0}'", eddRow("Dnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
             targetRow.Table.DataSet.Tables("rt_analyte_detail").Rows.Add(r)
         End If
-        Return row("Dnapl_cas_rn")
+        Return eddRow("Dnapl_cas_rn")
     End Function
 
     Function HasValue(ByVal eddRow As DataRow, ByVal column As String) As Boolean

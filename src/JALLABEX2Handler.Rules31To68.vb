@@ -139,7 +139,7 @@ Partial Public Class JALLABEX2Handler
                  _Err.Check(EddErrors.ERR69)) Then
 
 
-                Dim county As New DataView(CType(_formatDefinition.package, DataSet).Tables("rt_county"))
+                Dim county As New DataView(_formatDefinition.package.Tables("rt_county"))
                 county.RowFilter = String.Format("county_code = '{0}' and state_code = '{1}'", e.Row.Item(countyName).ToString, e.Row.Item(stateName).ToString)
                 If county.ToTable.Rows.Count <= 0 Then
                     AddError(e.Row, e.Row.Table.Columns(countyName), EddErrors.ERR20)
@@ -172,9 +172,9 @@ Partial Public Class JALLABEX2Handler
                         Exit Sub
                     End If
 
-                    Dim tmp As DataTable = CType(_formatDefinition.package, DataSet).Tables("dt_location")
+                    Dim dtLocation As DataTable = _formatDefinition.package.Tables("dt_location")
 
-                    If tmp.Select(String.Format("facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, sysLoc.Replace("'", "''"))).Length = 0 Then
+                    If dtLocation.Select(String.Format("facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, sysLoc.Replace("'", "''"))).Length = 0 Then
                         If Not dbSysLocCodes.Contains(sysLoc) Then
                             If _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_location where facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, sysLoc.Replace("'", "''"))) Is Nothing Then
                                 AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.ERR22)
@@ -215,9 +215,9 @@ Partial Public Class JALLABEX2Handler
                         Exit Sub
                     End If
 
-                    Dim tmp As DataTable = CType(_formatDefinition.package, DataSet).Tables("dt_subfacility")
+                    Dim dtSubfacility As DataTable = _formatDefinition.package.Tables("dt_subfacility")
 
-                    If tmp.Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, bldgCode.Replace("'", "''"))).Length = 0 Then
+                    If dtSubfacility.Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, bldgCode.Replace("'", "''"))).Length = 0 Then
                         If Not dbSubfacilities.Contains(bldgCode) Then
                             If _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, bldgCode.Replace("'", "''"))) Is Nothing Then
                                 AddError(e.Row, e.Row.Table.Columns("building_code"), EddErrors.ERR23)
@@ -634,7 +634,7 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             If (Not .IsNull("sample_matrix_code")) AndAlso _
                 .Item("sample_type_code").ToString.ToUpperInvariant = "N" AndAlso _
-                CType(_formatDefinition.package, DataSet).Tables("rt_matrix").Select(String.Format("matrix_code = '{0}' and (matrix_class = 'LAB' or matrix_class is null)", .Item("sample_matrix_code").ToString)).Length > 0 Then
+                _formatDefinition.package.Tables("rt_matrix").Select(String.Format("matrix_code = '{0}' and (matrix_class = 'LAB' or matrix_class is null)", .Item("sample_matrix_code").ToString)).Length > 0 Then
                 AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.ERR56)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.ERR56)
@@ -665,7 +665,7 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             If (Not .IsNull("sample_type_code")) AndAlso _
                 .Item("sample_source").ToString.ToUpperInvariant = "FIELD" AndAlso _
-                CType(_formatDefinition.package, DataSet).Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and (sample_type_class = 'FQ' or sample_type_class = 'NF')", .Item("sample_type_code").ToString)).Length = 0 Then
+                _formatDefinition.package.Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and (sample_type_class = 'FQ' or sample_type_class = 'NF')", .Item("sample_type_code").ToString)).Length = 0 Then
                 AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.ERR58)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.ERR58)
@@ -680,7 +680,7 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             If (Not .IsNull("sample_type_code")) AndAlso _
                 .Item("sample_source").ToString.ToUpperInvariant = "LAB" AndAlso _
-                CType(_formatDefinition.package, DataSet).Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and sample_type_class = 'LQ'", .Item("sample_type_code").ToString)).Length = 0 Then
+                _formatDefinition.package.Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and sample_type_class = 'LQ'", .Item("sample_type_code").ToString)).Length = 0 Then
                 AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.ERR59)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.ERR59)
@@ -695,7 +695,7 @@ Partial Public Class JALLABEX2Handler
         With e.Row
             If (Not .IsNull("parent_sample_code")) AndAlso _
                 (Not .IsNull("sample_type_code")) AndAlso _
-                CType(_formatDefinition.package, DataSet).Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and needs_parent_sample = 'N'", .Item("sample_type_code").ToString)).Length > 0 Then
+                _formatDefinition.package.Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and needs_parent_sample = 'N'", .Item("sample_type_code").ToString)).Length > 0 Then
                 AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.ERR60)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.ERR60)
