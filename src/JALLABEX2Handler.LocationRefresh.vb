@@ -6,10 +6,6 @@ Imports SyreRa.EDP
 Partial Public Class JALLABEX2Handler
 	Inherits EddCustomHandler
 
-#Region "'I:LocationHandlers'"
-
-#Region "'M:Location_Refresh(System.Object,System.Object,System.Object)'"
-
 ''' <summary>
 ''' Fields not named below trigger no re-check.
 ''' </summary>
@@ -70,10 +66,6 @@ Private Sub Location_Refresh(sender As Object, e As Object, edp As Object)
 
 	End If
 End Sub
-
-#End Region
-
-#End Region
 
 
 End Class

@@ -13,12 +13,7 @@ Imports SyreRa.Common.Data
 Partial Public Class JALLABEX2Handler
     Inherits EddCustomHandler
 
-    ' Tables
-
-
-    'Other 
-
-#Region " 1) Identify Target Sample "
+#Region " Identify Target Sample "
 
     ''' <summary>
     ''' Returns the sample id for the row's sys_sample_code. The last code and its id are kept in

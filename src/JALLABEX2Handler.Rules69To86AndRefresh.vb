@@ -7,9 +7,6 @@ Imports System.IO
 Partial Public Class JALLABEX2Handler
     Inherits SyreRa.EDP.EddCustomHandler
 
-#Region "Property definitions Json file"
-#End Region
-
     ''' <summary>
     ''' Value and unit must be filled together. The error is set on whichever one is empty and
     ''' removed from the filled one. When both are filled or both are empty, it is cleared from

@@ -1,7 +1,7 @@
 Partial Public Class JALLABEX2Handler
   Inherits SyreRa.EDP.EddCustomHandler
 
-#Region "Visual Indicators"
+#Region "Vapour Intrusion"
   Private Sub VI_Locations_Refresh(ByVal sender As Object, ByVal e As Object, ByVal edp As Object)
     ' Keys are lowercased, so the case labels must stay lowercase; any other column refreshes
     ' nothing here.

@@ -4,10 +4,6 @@ Partial Public Class JALLABEX2Handler
     Inherits EddCustomHandler
 
 
-#Region " General Form Customization"
-
-#End Region
-
 #Region " Form Events"
 
 #Region " Tables "
