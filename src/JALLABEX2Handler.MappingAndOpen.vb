@@ -583,11 +583,12 @@ Partial Public Class JALLABEX2Handler
     End Function
 
     Public Function Populate_dnapl_analyte_detail(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As String
-        Dim r As DataRow = targetRow.Table.DataSet.Tables("rt_analyte_detail").NewRow
+        Dim rt As DataTable = targetRow.Table.DataSet.Tables("rt_analyte_detail")
+        Dim r As DataRow = rt.NewRow
         r("cas_rn") = eddRow("Dnapl_cas_rn")
         r("status_flag") = "R"
-        If targetRow.Table.DataSet.Tables("rt_analyte_detail").Select(String.Format("cas_rn='{0}'", eddRow("Dnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
-            targetRow.Table.DataSet.Tables("rt_analyte_detail").Rows.Add(r)
+        If rt.Select(String.Format("cas_rn='{0}'", eddRow("Dnapl_cas_rn").ToString.Replace("'", "''"))).Length = 0 Then
+            rt.Rows.Add(r)
         End If
         Return eddRow("Dnapl_cas_rn")
     End Function
